@@ -53,10 +53,10 @@ Public Class fFILE
 
 
             If oFileDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                ' Any dot after the second character of the full path keeps the name as chosen;
+                ' Any dot in the chosen file name, not its folder, keeps the name as chosen;
                 ' otherwise the default extension is appended, so "C:\data\report" with "csv"
                 ' becomes "C:\data\report.csv".
-                If oFileDialog.FileName.IndexOf(".") > 1 Then
+                If IO.Path.GetFileName(oFileDialog.FileName).IndexOf(".") >= 0 Then
                     fname = oFileDialog.FileName
                 Else
                     fname = oFileDialog.FileName + "." + FileDialog_DefaultExt
@@ -206,7 +206,7 @@ Public Class fFILE
         End Try
     End Sub
 
-    Public Function rwLength() As Integer
+    Public Function rwLength() As Long
         Try
             ' Before any Open or Create, or on failure, this raises onError and returns 0.
             rwLength = fStream.Length

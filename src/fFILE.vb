@@ -8,7 +8,7 @@ Public Class fFILE
     ''' Valid only while State is fOpen.
     ''' </summary>
     Private fStream As FileStream
-    Public State As Integer = 0
+    Public State As Integer = fState.fClosed
     Public Event onError(ByVal Description As String)
     Public Event onClose()
     Public Function OpenFileDialog() As String

@@ -44,7 +44,6 @@ Public Class fFILE
             Dim oFileDialog As New System.Windows.Forms.SaveFileDialog()
             oFileDialog.AddExtension = False
             oFileDialog.FileName = Filename
-            oFileDialog.AddExtension = False
 
             If FileDialog_Filter <> "" Then
                 oFileDialog.Filter = FileDialog_Filter

@@ -84,13 +84,11 @@ Public Class fFILE
             oFolderDialog.RootFolder = System.Environment.SpecialFolder.MyComputer
             oFolderDialog.SelectedPath = Folder
 
-            Dim result As DialogResult = oFolderDialog.ShowDialog()
-
-            If result = Windows.Forms.DialogResult.OK Then
+            If oFolderDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 fname = oFolderDialog.SelectedPath
             End If
 
-        Catch ex As Exception
+        Catch
             RaiseEvent onError(Err.Description)
         End Try
 

@@ -282,14 +282,10 @@ Public Class fFILE
     End Function
 
     Private Function StringToBytes(ByVal Data As String) As Byte()
-        Dim enc As System.Text.Encoding
-        enc = System.Text.Encoding.Default
-        Return enc.GetBytes(Data)
+        Return System.Text.Encoding.Default.GetBytes(Data)
     End Function
 
     Private Function BytesToString(ByVal Data() As Byte, ByVal Count As Integer) As String
-        Dim enc As System.Text.Encoding
-        enc = System.Text.Encoding.Default
-        Return enc.GetString(Data, 0, Count)
+        Return System.Text.Encoding.Default.GetString(Data, 0, Count)
     End Function
 End Class

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' Jobs 1 to 3 on Mono's real dialogs, answered through xdotool as a user would (needs an X display).
+' OpenFileDialog, SaveFileDialog and OpenFolderDialog on Mono's real dialogs, answered through xdotool as a user would (needs an X display).
 Public Class DialogTests
     Inherits Caller
 

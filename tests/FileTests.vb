@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' Jobs 4 to 9 on real files in a folder of their own.
+' Exists, Renname, Delete, Length, Create and Open on real files in a folder of their own.
 Public Class FileTests
     Inherits Caller
     Private Closes As Integer
